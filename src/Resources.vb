@@ -593,6 +593,24 @@ Partial Public Class Resources
     End Function
 
     ''' <summary>
+    ''' The interior trim colour, which SaveVehicle writes as TrimColor.
+    ''' </summary>
+    Public Shared Function GetVehicleInteriorTrimColor(ByVal vehicle As Vehicle) As Integer
+        Dim TrimColor As New OutputArgument
+        Native.Function.Call(Hash.GET_VEHICLE_INTERIOR_COLOR, vehicle.Handle, TrimColor)
+        Return TrimColor.GetResult(Of Integer)()
+    End Function
+
+    ''' <summary>
+    ''' The dashboard colour, which SaveVehicle writes as DashboardColor.
+    ''' </summary>
+    Public Shared Function GetVehicleInteriorDashboardColor(ByVal vehicle As Vehicle) As Integer
+        Dim DashboardColor As New OutputArgument
+        Native.Function.Call(Hash.GET_VEHICLE_DASHBOARD_COLOR, vehicle.Handle, DashboardColor)
+        Return DashboardColor.GetResult(Of Integer)()
+    End Function
+
+    ''' <summary>
     ''' Returns Nothing when the model is not in the game image or is not valid.
     ''' </summary>
     Public Shared Function CreateVehicle(ByVal VehicleHash As Integer, ByVal Position As Vector3, ByVal Heading As Single) As Vehicle
