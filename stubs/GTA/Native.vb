@@ -94,13 +94,13 @@ Namespace GTA.Native
         End Function
 
         Private Shared Function EntityOf(ByVal arg As Object) As Entity
-            If arg Is Nothing OrElse TypeOf arg Is Entity Then Return arg
-            Return World.Entities.Find(Function(e) e.Handle = CInt(arg))
+            If TypeOf arg Is Integer Then Return World.Entities.Find(Function(e) e.Handle = CInt(arg))
+            Return TryCast(arg, Entity)
         End Function
 
         Private Shared Function Run(ByVal hash As Hash, ByVal args As Object()) As Object
             Dim v As Vehicle = Nothing
-            If args.Length > 0 AndAlso Not TypeOf args(0) Is String AndAlso Not TypeOf args(0) Is Blip Then v = TryCast(EntityOf(args(0)), Vehicle)
+            If args.Length > 0 Then v = TryCast(EntityOf(args(0)), Vehicle)
             ' Like the game, a vehicle native on an entity that does not exist does nothing.
             If v Is Nothing AndAlso (hash.ToString().Contains("VEHICLE") OrElse hash = Hash.IS_TOGGLE_MOD_ON OrElse hash = Hash._0x25BC98A59C4EE7FC) Then Return Nothing
             Select Case hash
