@@ -351,12 +351,12 @@ Public Class MyRide
     Shared Sub VehicleNearbyOntick()
         Try
             Dim nearbyVehicles() = World.GetNearbyVehicles(PlayerPed.Position, 10)
+            Dim PromptedVehicle As Vehicle = Nothing
             For index As Integer = 0 To nearbyVehicles.Length - 1
                 ' TargetVehicle is a shared field, overwritten for each nearby vehicle. After the
-                ' loop it holds the last one, which is what OnKeyUp then tests.
+                ' loop it is set back to the last one prompted, if any, for OnKeyUp to test.
                 TargetVehicle = nearbyVehicles(index)
-                ' The distance is stored in a shared field, and OnKeyUp reuses it for the last
-                ' vehicle in the loop.
+                ' The distance is stored in a shared field, and OnKeyUp reuses it.
                 TargetVehicleDistance = World.GetDistance(PlayerPed.Position, nearbyVehicles(index).Position)
                 If PlayerName = "Michael" Then
                     If Not PlayerPed.IsInVehicle _
@@ -365,13 +365,14 @@ Public Class MyRide
                         AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                         And Not TargetVehicle.CurrentBlip.IsFlashing _
                         AndAlso CInt(TargetVehicle.CurrentBlip.Sprite) <> 225 _
-                        AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                        AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                         ' A character may unlock their own colour and white. White is the colour
                         ' saved for "Unknown" or unmatched players.
                         If TargetVehicle.CurrentBlip.Color = BlipColor.Blue Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                             ' The help text is drawn for one frame only, so it has to be requested
                             ' on every tick while the conditions hold.
                             Resources.DisplayHelpTextThisFrame("Press ~INPUT_CONTEXT~ to unlock " & TargetVehicle.FriendlyName & ".", False, True, Resources.HelpShape.Shape2)
+                            PromptedVehicle = TargetVehicle
                         End If
                     End If
                 ElseIf PlayerName = "Franklin" Then
@@ -381,9 +382,10 @@ Public Class MyRide
                         AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                         And Not TargetVehicle.CurrentBlip.IsFlashing _
                         AndAlso CInt(TargetVehicle.CurrentBlip.Sprite) <> 225 _
-                        AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                        AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                         If TargetVehicle.CurrentBlip.Color = BlipColor.Green Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                             Resources.DisplayHelpTextThisFrame("Press ~INPUT_CONTEXT~ to unlock " & TargetVehicle.FriendlyName & ".", False, True, Resources.HelpShape.Shape2)
+                            PromptedVehicle = TargetVehicle
                         End If
                     End If
                 ElseIf PlayerName = "Trevor" Then
@@ -393,9 +395,10 @@ Public Class MyRide
                         AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                         And Not TargetVehicle.CurrentBlip.IsFlashing _
                         AndAlso CInt(TargetVehicle.CurrentBlip.Sprite) <> 225 _
-                        AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                        AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                         If TargetVehicle.CurrentBlip.Color = CType(17, BlipColor) Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                             Resources.DisplayHelpTextThisFrame("Press ~INPUT_CONTEXT~ to unlock " & TargetVehicle.FriendlyName & ".", False, True, Resources.HelpShape.Shape2)
+                            PromptedVehicle = TargetVehicle
                         End If
                     End If
                 ElseIf PlayerName = "Player3" Then
@@ -405,9 +408,10 @@ Public Class MyRide
                         AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                         And Not TargetVehicle.CurrentBlip.IsFlashing _
                         AndAlso CInt(TargetVehicle.CurrentBlip.Sprite) <> 225 _
-                        AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                        AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                         If TargetVehicle.CurrentBlip.Color = BlipColor.Yellow Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                             Resources.DisplayHelpTextThisFrame("Press ~INPUT_CONTEXT~ to unlock " & TargetVehicle.FriendlyName & ".", False, True, Resources.HelpShape.Shape2)
+                            PromptedVehicle = TargetVehicle
                         End If
                     End If
                 Else
@@ -417,9 +421,10 @@ Public Class MyRide
                         AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                         And Not TargetVehicle.CurrentBlip.IsFlashing _
                         AndAlso CInt(TargetVehicle.CurrentBlip.Sprite) <> 225 _
-                        AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                        AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                         If TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                             Resources.DisplayHelpTextThisFrame("Press ~INPUT_CONTEXT~ to unlock " & TargetVehicle.FriendlyName & ".", False, True, Resources.HelpShape.Shape2)
+                            PromptedVehicle = TargetVehicle
                         End If
                     End If
                 End If
@@ -433,7 +438,7 @@ Public Class MyRide
                             AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                             AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                             AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                            AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                            AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                             If TargetVehicle.CurrentBlip.Color = BlipColor.Blue Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                                 Resources.SetEngineOnOff(TargetVehicle, True)
                                 TargetVehicle.SoundHorn(200)
@@ -465,7 +470,7 @@ Public Class MyRide
                             AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                             AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                             AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                            AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                            AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                             If TargetVehicle.CurrentBlip.Color = BlipColor.Green Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                                 Resources.SetEngineOnOff(TargetVehicle, True)
                                 TargetVehicle.SoundHorn(200)
@@ -490,7 +495,7 @@ Public Class MyRide
                             AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                             AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                             AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                            AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                            AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                             If TargetVehicle.CurrentBlip.Color = CType(17, BlipColor) Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                                 Resources.SetEngineOnOff(TargetVehicle, True)
                                 TargetVehicle.SoundHorn(200)
@@ -515,7 +520,7 @@ Public Class MyRide
                             AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                             AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                             AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                            AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                            AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                             If TargetVehicle.CurrentBlip.Color = BlipColor.Yellow Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                                 Resources.SetEngineOnOff(TargetVehicle, True)
                                 TargetVehicle.SoundHorn(200)
@@ -543,7 +548,7 @@ Public Class MyRide
                             AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                             AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                             AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                            AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                            AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                             If TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                                 Resources.SetEngineOnOff(TargetVehicle, True)
                                 TargetVehicle.SoundHorn(200)
@@ -563,6 +568,11 @@ Public Class MyRide
                 End If
 
             Next
+            ' OnKeyUp unlocks the vehicle whose prompt is shown, not the last one examined.
+            If PromptedVehicle IsNot Nothing Then
+                TargetVehicle = PromptedVehicle
+                TargetVehicleDistance = World.GetDistance(PlayerPed.Position, TargetVehicle.Position)
+            End If
         Catch ex As Exception
             logger.Log(ex.Message & " " & ex.StackTrace)
         End Try
@@ -588,7 +598,7 @@ Public Class MyRide
                         AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                         AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                         AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                        AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                        AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                         If TargetVehicle.CurrentBlip.Color = BlipColor.Blue Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                             Resources.DisplayHelpTextThisFrame("Press ~INPUT_CONTEXT~ to unlock " & TargetVehicle.FriendlyName & ".", False, True, Resources.HelpShape.Shape2)
                         End If
@@ -599,7 +609,7 @@ Public Class MyRide
                         AndAlso (Resources.IsDoorLocked(TargetVehicle) = 7 _
                         AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                         AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                        AndAlso TargetVehicle.Model.Hash <> 3338918751) Then
+                        AndAlso TargetVehicle.Model.Hash <> -956048545) Then
                         If TargetVehicle.CurrentBlip.Color = BlipColor.Green Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                             Resources.DisplayHelpTextThisFrame("Press ~INPUT_CONTEXT~ to unlock " & TargetVehicle.FriendlyName & ".", False, True, Resources.HelpShape.Shape2)
                         End If
@@ -610,7 +620,7 @@ Public Class MyRide
                         AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                         AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                         AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                        AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                        AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                         If TargetVehicle.CurrentBlip.Color = CType(17, BlipColor) Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                             Resources.DisplayHelpTextThisFrame("Press ~INPUT_CONTEXT~ to unlock " & TargetVehicle.FriendlyName & ".", False, True, Resources.HelpShape.Shape2)
                         End If
@@ -621,7 +631,7 @@ Public Class MyRide
                         AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                         AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                         AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                        AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                        AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                         If TargetVehicle.CurrentBlip.Color = BlipColor.Yellow Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                             Resources.DisplayHelpTextThisFrame("Press ~INPUT_CONTEXT~ to unlock " & TargetVehicle.FriendlyName & ".", False, True, Resources.HelpShape.Shape2)
                         End If
@@ -632,7 +642,7 @@ Public Class MyRide
                         AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                         AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                         AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                        AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                        AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                         If TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                             Resources.DisplayHelpTextThisFrame("Press ~INPUT_CONTEXT~ to unlock " & TargetVehicle.FriendlyName & ".", False, True, Resources.HelpShape.Shape2)
                         End If
@@ -645,7 +655,7 @@ Public Class MyRide
                             AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                             AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                             AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                            AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                            AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                             If TargetVehicle.CurrentBlip.Color = BlipColor.Blue Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                                 Resources.SetEngineOnOff(TargetVehicle, True)
                                 TargetVehicle.SoundHorn(200)
@@ -669,7 +679,7 @@ Public Class MyRide
                             AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                             AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                             AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                            AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                            AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                             If TargetVehicle.CurrentBlip.Color = BlipColor.Green Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                                 Resources.SetEngineOnOff(TargetVehicle, True)
                                 TargetVehicle.SoundHorn(200)
@@ -693,7 +703,7 @@ Public Class MyRide
                             AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                             AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                             AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                            AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                            AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                             If TargetVehicle.CurrentBlip.Color = CType(17, BlipColor) Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                                 Resources.SetEngineOnOff(TargetVehicle, True)
                                 TargetVehicle.SoundHorn(200)
@@ -717,7 +727,7 @@ Public Class MyRide
                             AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                             AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                             AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                            AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                            AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                             If TargetVehicle.CurrentBlip.Color = BlipColor.Yellow Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                                 Resources.SetEngineOnOff(TargetVehicle, True)
                                 TargetVehicle.SoundHorn(200)
@@ -741,7 +751,7 @@ Public Class MyRide
                             AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                             AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                             AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                            AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                            AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                             If TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                                 Resources.SetEngineOnOff(TargetVehicle, True)
                                 TargetVehicle.SoundHorn(200)
@@ -766,8 +776,8 @@ Public Class MyRide
     End Sub
 
     ''' <summary>
-    ''' The SaveVehicle key both saves the last vehicle while on foot and unlocks TargetVehicle, and
-    ''' both blocks are tested on the same key release.
+    ''' The SaveVehicle key saves the last vehicle while on foot, or else unlocks TargetVehicle. A
+    ''' release that saves does not go on to the unlock, which would open the car it just locked.
     ''' </summary>
     Sub OnKeyUp(o As Object, e As System.Windows.Forms.KeyEventArgs)
         Try
@@ -814,7 +824,7 @@ Public Class MyRide
                         Player.LastVehicle.RightIndicatorLightOn = False
                         Resources.SetEngineOnOff(Player.LastVehicle, False)
                         Player.LastVehicle.HasAlarm = True
-
+                        Exit Sub
                     End If
                 End If
             End If
@@ -827,7 +837,7 @@ Public Class MyRide
                     AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                     AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                     AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                    AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                    AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                     If TargetVehicle.CurrentBlip.Color = BlipColor.Blue Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                         Resources.SetEngineOnOff(TargetVehicle, True)
                         TargetVehicle.SoundHorn(200)
@@ -850,7 +860,7 @@ Public Class MyRide
                     AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                     AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                     AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                    AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                    AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                     If TargetVehicle.CurrentBlip.Color = BlipColor.Green Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                         Resources.SetEngineOnOff(TargetVehicle, True)
                         TargetVehicle.SoundHorn(200)
@@ -873,7 +883,7 @@ Public Class MyRide
                     AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                     AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                     AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                    AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                    AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                     If TargetVehicle.CurrentBlip.Color = CType(17, BlipColor) Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                         Resources.SetEngineOnOff(TargetVehicle, True)
                         TargetVehicle.SoundHorn(200)
@@ -896,7 +906,7 @@ Public Class MyRide
                     AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                     AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                     AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                    AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                    AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                     If TargetVehicle.CurrentBlip.Color = BlipColor.Yellow Or TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                         Resources.SetEngineOnOff(TargetVehicle, True)
                         TargetVehicle.SoundHorn(200)
@@ -919,7 +929,7 @@ Public Class MyRide
                     AndAlso Resources.IsDoorLocked(TargetVehicle) = 7 _
                     AndAlso Not TargetVehicle.CurrentBlip.IsFlashing _
                     AndAlso (CInt(TargetVehicle.CurrentBlip.Sprite) <> 225) _
-                    AndAlso TargetVehicle.Model.Hash <> 3338918751 Then
+                    AndAlso TargetVehicle.Model.Hash <> -956048545 Then
                     If TargetVehicle.CurrentBlip.Color = BlipColor.White Then
                         Resources.SetEngineOnOff(TargetVehicle, True)
                         TargetVehicle.SoundHorn(200)

@@ -38,7 +38,7 @@ Public Class JobTests
     End Sub
 
     <Test>
-    Public Sub TheSaveVehicleKeySavesTheLastVehicle()
+    Public Sub TheSaveVehicleKeySavesTheLastVehicleThenUnlocksThePromptedOne()
         Start("F5")
         Run("spawn Zentorno Z1 0 0 0", "enter Z1", "leave", "tick", "key F6")
         Assert.That(IO.File.Exists(SavedFile("Z1")), [Is].False)
@@ -46,6 +46,9 @@ Public Class JobTests
         Assert.That(CFGread.ReadCfgValue("VehicleModel", SavedFile("Z1")), [Is].EqualTo("Zentorno"))
         Assert.That(VehicleOf("Z1").IsPersistent, [Is].True)
         Assert.That(VehicleOf("Z1").CurrentBlip.Color, [Is].EqualTo(BlipColor.Blue))
+        Assert.That(LockOf(VehicleOf("Z1")), [Is].EqualTo(7))
+        Run("spawn Adder A1 4 0 0", "tick", "key F5")
+        Assert.That(LockOf(VehicleOf("Z1")), [Is].EqualTo(1))
     End Sub
 
     <Test>
