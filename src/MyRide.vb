@@ -214,7 +214,7 @@ Public Class MyRide
             If PlayerName = "Michael" AndAlso PlayerPed.IsInVehicle() Then
                 ' Both the sprite and the owner's colour must match. Vehicles that carry another
                 ' character's colour keep their blip and file.
-                If CInt(PlayerPed.CurrentVehicle.CurrentBlip.Sprite) = 198 _
+                If PlayerPed.CurrentVehicle.CurrentBlip.Sprite = BlipSprite.Taxi _
                                 AndAlso PlayerPed.CurrentVehicle.CurrentBlip.Color = BlipColor.Blue Then
                     PlayerPed.CurrentVehicle.CurrentBlip.Remove()
                     ' Saved files are named by number plate only. Two vehicles with the same plate
@@ -226,7 +226,7 @@ Public Class MyRide
                     PlayerPed.CurrentVehicle.IsPersistent = False
                 End If
             ElseIf PlayerName = "Franklin" AndAlso PlayerPed.IsInVehicle() Then
-                If CInt(PlayerPed.CurrentVehicle.CurrentBlip.Sprite) = 198 _
+                If PlayerPed.CurrentVehicle.CurrentBlip.Sprite = BlipSprite.Taxi _
                                 AndAlso PlayerPed.CurrentVehicle.CurrentBlip.Color = BlipColor.Green Then
                     PlayerPed.CurrentVehicle.CurrentBlip.Remove()
                     If System.IO.File.Exists(MyRidesPath & PlayerPed.CurrentVehicle.NumberPlate & ".cfg") Then
@@ -236,7 +236,7 @@ Public Class MyRide
                     PlayerPed.CurrentVehicle.IsPersistent = False
                 End If
             ElseIf PlayerName = "Trevor" AndAlso PlayerPed.IsInVehicle() Then
-                If CInt(PlayerPed.CurrentVehicle.CurrentBlip.Sprite) = 198 _
+                If PlayerPed.CurrentVehicle.CurrentBlip.Sprite = BlipSprite.Taxi _
                                 AndAlso PlayerPed.CurrentVehicle.CurrentBlip.Color = CType(17, BlipColor) Then
                     PlayerPed.CurrentVehicle.CurrentBlip.Remove()
                     If System.IO.File.Exists(MyRidesPath & PlayerPed.CurrentVehicle.NumberPlate & ".cfg") Then
@@ -246,7 +246,7 @@ Public Class MyRide
                     PlayerPed.CurrentVehicle.IsPersistent = False
                 End If
             ElseIf PlayerName = "Player3" AndAlso PlayerPed.IsInVehicle() Then
-                If CInt(PlayerPed.CurrentVehicle.CurrentBlip.Sprite) = 198 _
+                If PlayerPed.CurrentVehicle.CurrentBlip.Sprite = BlipSprite.Taxi _
                                 AndAlso PlayerPed.CurrentVehicle.CurrentBlip.Color = BlipColor.Yellow Then
                     PlayerPed.CurrentVehicle.CurrentBlip.Remove()
                     If System.IO.File.Exists(MyRidesPath & PlayerPed.CurrentVehicle.NumberPlate & ".cfg") Then
@@ -256,7 +256,7 @@ Public Class MyRide
                     PlayerPed.CurrentVehicle.IsPersistent = False
                 End If
             ElseIf PlayerName = "Unknown" AndAlso PlayerPed.IsInVehicle Then
-                If CInt(PlayerPed.CurrentVehicle.CurrentBlip.Sprite) = 198 _
+                If PlayerPed.CurrentVehicle.CurrentBlip.Sprite = BlipSprite.Taxi _
                                 AndAlso PlayerPed.CurrentVehicle.CurrentBlip.Color = BlipColor.White Then
                     PlayerPed.CurrentVehicle.CurrentBlip.Remove()
                     If System.IO.File.Exists(MyRidesPath & PlayerPed.CurrentVehicle.NumberPlate & ".cfg") Then

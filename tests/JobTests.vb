@@ -31,7 +31,7 @@ Public Class JobTests
         For Each restored In {michaels, franklins}
             Assert.That(restored.IsPersistent And restored.HasAlarm, [Is].True)
             Assert.That(LockOf(restored), [Is].EqualTo(7))
-            Assert.That(CInt(restored.CurrentBlip.Sprite), [Is].EqualTo(198))
+            Assert.That(restored.CurrentBlip.Sprite, [Is].EqualTo(BlipSprite.Taxi))
         Next
         Run("tick 90")
         Assert.That(Printed(), Does.Contain("Loaded 2 vehicle(s)."))
