@@ -44,7 +44,7 @@ Partial Public Class Resources
     ''' The native's result is returned as a signed Int32.
     ''' </summary>
     Public Shared Function GetHashKey(ByVal s As String) As Int32 ' Return the GetHashKey
-        Return Native.Function.Call(Of Int32)(&HD24D37CC275948CC, s)
+        Return Native.Function.Call(Of Int32)(Hash.GET_HASH_KEY, s)
     End Function
 
 
