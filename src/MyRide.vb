@@ -587,8 +587,7 @@ Public Class MyRide
             ' When nothing is hit, TargetVehicle keeps its previous value, and OnKeyUp may still
             ' act on it.
             If RayCast.DitHitEntity Then
-                Dim ent = RayCast.HitEntity
-                TargetVehicle = ent
+                TargetVehicle = RayCast.HitEntity
                 TargetVehicleDistance = World.GetDistance(PlayerPed.Position, TargetVehicle.Position)
                 If PlayerName = "Michael" Then
                     ' Unlike the nearby mode, the look-at checks do not require the player to be
