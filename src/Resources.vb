@@ -466,12 +466,12 @@ Partial Public Class Resources
     ''' The three calls must run in this order: the entry first, then the text component, then the
     ''' call that applies it to the blip.
     ''' </summary>
-    Public Shared Sub SetBlipName(ByVal BlipString As String, ByVal BlipName As Blip)
+    Public Shared Sub SetBlipName(ByVal BlipName As String, ByVal Blip As Blip)
         ' set a custom blip name
 
         Native.Function.Call(Hash._SET_TEXT_ENTRY_2, "STRING")
-        Native.Function.Call(Hash._ADD_TEXT_COMPONENT_STRING, BlipString)
-        Native.Function.Call(Hash._0xBC38B49BCB83BC9B, BlipName)
+        Native.Function.Call(Hash._ADD_TEXT_COMPONENT_STRING, BlipName)
+        Native.Function.Call(Hash._0xBC38B49BCB83BC9B, Blip)
     End Sub
 
     ''' <summary>
