@@ -39,7 +39,7 @@ Public Class MyRide
     Public Shared SixCarGarageDistance As Single
     ''' <summary>
     ''' Saving by the Context control is refused within 30 units of TenCarGarage and within 20 units
-    ''' of SixCarGarage. See the checks at 209 and 210.
+    ''' of SixCarGarage. See the Context save in OnTick.
     ''' </summary>
     Public Shared TenCarGarage As New Vector3(228.7026F, -989.8284F, -98.9999F)
     Public Shared SixCarGarage As New Vector3(197.9781F, -1000.8287F, -98.9999F)
@@ -279,7 +279,7 @@ Public Class MyRide
                                         If Not System.IO.File.Exists(MyRidesPath & Player.LastVehicle.NumberPlate & ".cfg") Then
                                             ' Engine, indicators and horn give one second of
                                             ' feedback. They are turned back off only after the
-                                            ' Wait at 242.
+                                            ' Wait below.
                                             Resources.SetEngineOnOff(Player.LastVehicle, True)
                                             Player.LastVehicle.LeftIndicatorLightOn = True
                                             Player.LastVehicle.RightIndicatorLightOn = True
